@@ -532,8 +532,9 @@ Public Class Cls_Report_Transfer_Receipt
         , ByVal EndDate As Date, ByRef StrErr As String _
         , ByRef ReturnDataSet As DataSet) As Boolean
         ' The header layout is built before the Try. An exception while building it is not turned
-        ' into StrErr here; it reaches the Try in Prepare_Report.
-        If Select_Sum = True Then
+        ' into StrErr here; it reaches the Try in Prepare_Report. Transfers always get the detailed
+        ' layout, since their rows are always detail rows.
+        If Select_Sum = True AndAlso Report_Type <> Report_Document.TransferIn AndAlso Report_Type <> Report_Document.TransferOut Then
             AddHeader_ByDate_Sum(ReturnDataSet, Report_Type)
         Else
             AddHeader_ByDate(ReturnDataSet, Report_Type)
@@ -541,8 +542,8 @@ Public Class Cls_Report_Transfer_Receipt
         Try
             Select Case Report_Type
                 ' Transfer reports always request detail rows (the summing argument is False) and
-                ' always use the detailed transfer fillers, whatever Select_Sum holds. Transfers
-                ' pass ToProLevelId in the position where the other report types pass 0.
+                ' always use the detailed header and transfer fillers, whatever Select_Sum holds.
+                ' Transfers pass ToProLevelId in the position where the other report types pass 0.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
                     Dim DocumentTypeAdd As String = ""
                     Dim DtIn As New DataTable
@@ -765,8 +766,8 @@ Public Class Cls_Report_Transfer_Receipt
         , ByVal EndDate As Date, ByRef StrErr As String _
         , ByRef ReturnDataSet As DataSet) As Boolean
         ' Summed and detailed reports build different column sets. The choice here must agree with
-        ' the filler chosen below for the same Select_Sum value.
-        If Select_Sum = True Then
+        ' the filler chosen below: transfers always fill detail rows, whatever Select_Sum holds.
+        If Select_Sum = True AndAlso Report_Type <> Report_Document.TransferIn AndAlso Report_Type <> Report_Document.TransferOut Then
             AddHeader_ByDiscription_Sum(ReturnDataSet, Report_Type)
         Else
             AddHeader_ByDescription(ReturnDataSet, Report_Type)
@@ -774,7 +775,7 @@ Public Class Cls_Report_Transfer_Receipt
         Try
             Select Case Report_Type
                 ' As in the by-date report, transfers always fetch detail rows, here grouped by
-                ' description, and ignore Select_Sum for the query and the filler.
+                ' description, and ignore Select_Sum for the header, the query and the filler.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
                     Dim DocumentTypeAdd As String = ""
                     Dim DtIn As New DataTable
@@ -984,16 +985,16 @@ Public Class Cls_Report_Transfer_Receipt
         , ByVal EndDate As Date, ByRef StrErr As String _
         , ByRef ReturnDataSet As DataSet) As Boolean
         ' The summed by-document layout has DocumentNumber as its key column, matching what
-        ' AddDataInDataSet_ForShow_SumByDocument writes.
-        If Select_Sum = True Then
+        ' AddDataInDataSet_ForShow_SumByDocument writes. Transfers always get the detailed layout.
+        If Select_Sum = True AndAlso Report_Type <> Report_Document.TransferIn AndAlso Report_Type <> Report_Document.TransferOut Then
             AddHeader_ByDocNo_Sum(ReturnDataSet, Report_Type)
         Else
             AddHeader_ByDocNo(ReturnDataSet, Report_Type)
         End If
         Try
             Select Case Report_Type
-                ' Transfers by document always fetch detail rows and use the detailed transfer
-                ' fillers, whatever Select_Sum holds.
+                ' Transfers by document always fetch detail rows and use the detailed header and
+                ' transfer fillers, whatever Select_Sum holds.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
                     Dim DocumentTypeAdd As String = ""
                     Dim DtIn As New DataTable

@@ -26,10 +26,10 @@ Public Class ClsFunction
         If Cbo.Items.Count > 0 Then
             If List > -1 Then
                 Select Case TypeList
-                    Case 1
+                    Case _TypeList.Index
                         Cbo.SelectedIndex = List
 
-                    Case 2
+                    Case _TypeList.Value
                         Cbo.SelectedValue = List
 
                 End Select
