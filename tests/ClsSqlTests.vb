@@ -4,10 +4,6 @@ Imports Xunit
 Public Class ClsSqlTests
     Private ReadOnly Sql As New ClsSql
 
-    Private Shared Function Column(ByVal Dt As DataTable, ByVal Name As String) As String()
-        Return Dt.Rows.Cast(Of DataRow)().Select(Function(Dr) Dr(Name).ToString()).ToArray()
-    End Function
-
     <Fact>
     Public Sub ChangeHeader_BuildsTheDisplayNumberWithTheYearSetting()
         Dim Conn = Fresh("INSERT INTO Property VALUES (1)",

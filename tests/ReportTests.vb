@@ -36,19 +36,16 @@ Public Class ReportTests
 
     Private Conn As MySqlConnection = Fresh(Rows)
 
-    ''' <summary>Prepare_Report as a page calls it for inventory 1 in March 2026; returns the Show table.</summary>
+    ''' <summary>Prepare_Report as a page calls it for inventory 1 from 1 March 2026; returns the Show table.</summary>
     Private Function Report(ByVal Group As By, ByVal Type As Doc, ByVal Sum As Boolean, Optional ByVal Status As String = "2",
-                            Optional ByVal MatID As Integer = -1, Optional ByVal VendorID As Integer = -1, Optional ByVal ToLevel As String = "0") As DataTable
+                            Optional ByVal MatID As Integer = -1, Optional ByVal VendorID As Integer = -1, Optional ByVal ToLevel As String = "0",
+                            Optional ByVal EndDate As String = "31/03/2026") As DataTable
         Dim Ds As New DataSet
         Dim StrErr As String = ""
         Assert.True(New Cls_Report_Transfer_Receipt().Prepare_Report(Conn, Group, Type, Status, Sum, "", "", -1, -1, MatID, -1, -1, VendorID, 1, ToLevel,
-                                                                    "01/03/2026", "31/03/2026", StrErr, Ds), StrErr)
+                                                                    "01/03/2026", EndDate, StrErr, Ds), StrErr)
         Assert.Equal(Ds.Tables("Show").Rows.Count, Ds.Tables("Report").Rows.Count)
         Return Ds.Tables("Show")
-    End Function
-
-    Private Shared Function Column(ByVal Dt As DataTable, ByVal Name As String) As String()
-        Return Dt.Rows.Cast(Of DataRow)().Select(Function(Dr) Dr(Name).ToString()).ToArray()
     End Function
 
     <Fact>
@@ -65,6 +62,8 @@ Public Class ReportTests
         Assert.Equal({"15.00", "2.00"}, Column(Summed, "Qty"))
         Assert.Equal({"395.00", "62.00"}, Column(Summed, "Total Cost (Exc.Vat)"))
         Assert.Equal({"422.65", "62.00"}, Column(Summed, "Total Cost (Inc.Vat)"))
+        ' The end day counts whole, and the days come in date order.
+        Assert.Equal({"02/03/2026", "05/03/2026", "01/04/2026"}, Column(Report(By.ByDate, Doc.Perchase, True, EndDate:="01/04/2026"), "DocumentDate"))
     End Sub
 
     <Fact>
@@ -128,6 +127,39 @@ Public Class ReportTests
         Assert.Equal({"Beta Supply"}, Column(Report(By.ByDate, Doc.Perchase, False, VendorID:=2), "VendorName"))
         Assert.Single(Column(Report(By.ByLocation, Doc.TransferOut, False, ToLevel:="2"), "To Location"))
         Assert.Empty(Column(Report(By.ByLocation, Doc.TransferOut, False, ToLevel:="1"), "To Location"))
+    End Sub
+
+    <Fact>
+    Public Sub LayoutBuilders_ResetTheTablesAPageGivesThem()
+        Dim Cls As New Cls_Report_Transfer_Receipt
+        Dim Dt As New DataTable
+        Dt.Columns.Add("Old")
+        Dt.Rows.Add("row")
+        Dim Layout = Function() Dt.Columns.Cast(Of DataColumn)().Select(Function(Col) Col.ColumnName & ":" & Col.DataType.Name).ToArray()
+
+        Cls.AddHeaderSum_ByVendor(Dt, True)
+        Assert.Equal({"Vendor:String", "Total:Decimal"}, Layout())
+        Assert.Empty(Dt.Rows)
+        Cls.AddHeaderSum_ByDescription(Dt, False)
+        Assert.Equal({"Description:String", "Total:String"}, Layout())
+        Cls.AddHeaderSum_ByDocNO(Dt, True)
+        Assert.Equal({"DocumentNumber:String", "Total:Decimal"}, Layout())
+        Cls.AddHeaderSum_ByLocation(Dt, False)
+        Assert.Equal({"Location:String", "Total:String"}, Layout())
+
+        Dim Ds As New DataSet
+        Cls.AddHeader_ByLocation(Ds, Doc.TransferIn)
+        Assert.Equal({"Show", "Report"}, Ds.Tables.Cast(Of DataTable)().Select(Function(T) T.TableName))
+        Assert.Equal("From Location", Ds.Tables(0).Columns(0).ColumnName)
+        Cls.AddHeader_ByVendor(Ds)
+        Assert.Equal(2, Ds.Tables.Count)
+        Assert.Equal("VendorName", Ds.Tables(1).Columns(0).ColumnName)
+        Assert.True(Ds.Tables(0).Columns.Contains("TotalCost(Exc.Vat)") AndAlso Ds.Tables(1).Columns.Contains("TotalCostExcludeVAT"))
+        Cls.AddHeader_ByDescription(Ds, Doc.Receipt)
+        Assert.Equal("MaterialCode", Ds.Tables(0).Columns(0).ColumnName)
+        Cls.AddHeader_ByDocNo(Ds, Doc.ReduceDecrease)
+        Assert.Equal("DocumentNumber", Ds.Tables(0).Columns(0).ColumnName)
+        Assert.True(Ds.Tables(1).Columns.Contains("Vat."))
     End Sub
 
     <Fact>

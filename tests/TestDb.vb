@@ -30,4 +30,9 @@ Public Module TestDb
         End Using
         Return New MySqlConnection(ConnectionString)
     End Function
+
+    ''' <summary>The values of one column, as text.</summary>
+    Public Function Column(ByVal Dt As DataTable, ByVal Name As String) As String()
+        Return Dt.Rows.Cast(Of DataRow)().Select(Function(Dr) Dr(Name).ToString()).ToArray()
+    End Function
 End Module
