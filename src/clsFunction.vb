@@ -24,7 +24,9 @@ Public Class ClsFunction
             AddFieldDataInCbo(Cbo, "--  All --", "-1", 0, False)
         End If
         If Cbo.Items.Count > 0 Then
-            If List > -1 Then
+            ' -1 selects nothing. A value that is not a number, as value mode may hold, is selected
+            ' as it is.
+            If Not IsNumeric(List) OrElse List > -1 Then
                 Select Case TypeList
                     Case _TypeList.Index
                         Cbo.SelectedIndex = List

@@ -29,6 +29,10 @@ Public Class ClsFunctionTests
         Dim ByValue As New DropDownList
         Func.AddDataTableIntoCbo(VendorGroups(), ByValue, "VendorGroupName", "VendorGroupID", "4", True, ClsFunction._TypeList.Value)
         Assert.Equal("Dry", ByValue.SelectedItem.Text)
+
+        Dim ByCode As New DropDownList
+        Func.AddDataTableIntoCbo(VendorGroups(), ByCode, "VendorGroupName", "VendorGroupCode", "G7", False, ClsFunction._TypeList.Value)
+        Assert.Equal("Fresh", ByCode.SelectedItem.Text)
     End Sub
 
     <Fact>

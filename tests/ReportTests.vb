@@ -85,6 +85,8 @@ Public Class ReportTests
         Dim Summed = Report(By.ByDescription, Doc.ReceivFromPO, True)
         Assert.Equal({"Rice", "Sugar"}, Column(Summed, "MaterialName"))
         Assert.Equal({"29.00", "80.00"}, Column(Summed, "Total Cost (Exc.Vat)"))
+        ' A summed transfer gives its detail rows.
+        Assert.Equal({"Rice"}, Column(Report(By.ByDescription, Doc.TransferOut, True), "MaterialName"))
     End Sub
 
     <Fact>
@@ -97,6 +99,8 @@ Public Class ReportTests
         Dim Summed = Report(By.ByDocNo, Doc.ReduceDecrease, True)
         Assert.Equal({"AA032569/000001", "AR032569/000001"}, Column(Summed, "DocumentNumber"))
         Assert.Equal({"28.00", "38.00"}, Column(Summed, "Total Cost (Exc.Vat)"))
+        ' A summed transfer gives its detail rows.
+        Assert.Equal({"TO032569/000005"}, Column(Report(By.ByDocNo, Doc.TransferIn, True), "ReferenceDocumentNumber"))
     End Sub
 
     <Fact>
