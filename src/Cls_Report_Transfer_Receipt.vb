@@ -545,30 +545,28 @@ Public Class Cls_Report_Transfer_Receipt
                 ' always use the detailed header and transfer fillers, whatever Select_Sum holds.
                 ' Transfers pass ToProLevelId in the position where the other report types pass 0.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
-                    Dim DocumentTypeAdd As String = ""
-                    Dim DtIn As New DataTable
-                    Dim DtOut As New DataTable
+                    Dim Dt As New DataTable
                     Select Case Report_Type
                         Case Report_Document.TransferIn
                             Dim StrDocType As String = TransferIn_Document
                             ' When the query returns False, the method stops and leaves StrErr as
                             ' set by DisplayInventoryReport. The headers are already in place and
                             ' the tables have no rows.
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDate, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDate, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
                             ' An empty result is not an error: the tables keep their headers with
                             ' no rows, and the method returns True.
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferIn_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferIn_Show(Conn, Dt, ReturnDataSet)
                             End If
                         Case Report_Document.TransferOut
                             Dim StrDocType As String = TransferOut_Document
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDate, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDate, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferOut_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferOut_Show(Conn, Dt, ReturnDataSet)
                             End If
                     End Select
 
@@ -777,25 +775,23 @@ Public Class Cls_Report_Transfer_Receipt
                 ' As in the by-date report, transfers always fetch detail rows, here grouped by
                 ' description, and ignore Select_Sum for the header, the query and the filler.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
-                    Dim DocumentTypeAdd As String = ""
-                    Dim DtIn As New DataTable
-                    Dim DtOut As New DataTable
+                    Dim Dt As New DataTable
                     Select Case Report_Type
                         Case Report_Document.TransferIn
                             Dim StrDocType As String = TransferIn_Document
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDescription, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDescription, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferIn_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferIn_Show(Conn, Dt, ReturnDataSet)
                             End If
                         Case Report_Document.TransferOut
                             Dim StrDocType As String = TransferOut_Document
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDescription, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDescription, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferOut_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferOut_Show(Conn, Dt, ReturnDataSet)
                             End If
                     End Select
 
@@ -996,25 +992,23 @@ Public Class Cls_Report_Transfer_Receipt
                 ' Transfers by document always fetch detail rows and use the detailed header and
                 ' transfer fillers, whatever Select_Sum holds.
                 Case Report_Document.TransferIn, Report_Document.TransferOut
-                    Dim DocumentTypeAdd As String = ""
-                    Dim DtIn As New DataTable
-                    Dim DtOut As New DataTable
+                    Dim Dt As New DataTable
                     Select Case Report_Type
                         Case Report_Document.TransferIn
                             Dim StrDocType As String = TransferIn_Document
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDocument, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByDocument, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferIn_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferIn_Show(Conn, Dt, ReturnDataSet)
                             End If
                         Case Report_Document.TransferOut
                             Dim StrDocType As String = TransferOut_Document
-                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDocument, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                            If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByDocument, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                                 Return False
                             End If
-                            If DtIn.Rows.Count > 0 Then
-                                Call AddDataTransferOut_Show(Conn, DtIn, ReturnDataSet)
+                            If Dt.Rows.Count > 0 Then
+                                Call AddDataTransferOut_Show(Conn, Dt, ReturnDataSet)
                             End If
                     End Select
 
@@ -1173,31 +1167,24 @@ Public Class Cls_Report_Transfer_Receipt
         ' and the query always asks for detail rows.
         Call AddHeader_ByLocation(ReturnDataSet, Report_Type)
         Try
-            Dim StrDoc As String = Nothing
-            If Report_Type = Report_Document.TransferIn Then
-                StrDoc = TransferIn_Document
-            Else
-                StrDoc = TransferOut_Document
-            End If
-            Dim DocumentTypeAdd As String = ""
-            Dim DtIn As New DataTable
+            Dim Dt As New DataTable
             ' Every report type other than TransferIn is queried and filled as TransferOut,
             ' including purchase and adjustment values.
             If Report_Type = Report_Document.TransferIn Then
                 Dim StrDocType As String = TransferIn_Document
-                If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByLocation, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferIn, pRoMiSeInventoryReportModule.ReportGroupBy.ByLocation, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                     Return False
                 End If
-                If DtIn.Rows.Count > 0 Then
-                    Call AddDataTransferIn_Show(Conn, DtIn, ReturnDataSet)
+                If Dt.Rows.Count > 0 Then
+                    Call AddDataTransferIn_Show(Conn, Dt, ReturnDataSet)
                 End If
             Else
                 Dim StrDocType As String = TransferOut_Document
-                If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByLocation, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, DtIn) = False Then
+                If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.TransferOut, pRoMiSeInventoryReportModule.ReportGroupBy.ByLocation, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, ToProLevelId, StartDate, EndDate, 1, StrErr, Dt) = False Then
                     Return False
                 End If
-                If DtIn.Rows.Count > 0 Then
-                    Call AddDataTransferOut_Show(Conn, DtIn, ReturnDataSet)
+                If Dt.Rows.Count > 0 Then
+                    Call AddDataTransferOut_Show(Conn, Dt, ReturnDataSet)
                 End If
             End If
             Return True
@@ -1275,7 +1262,6 @@ Public Class Cls_Report_Transfer_Receipt
         End If
         Try
             Dim Dt As New DataTable
-            Dim DtSum As New DataTable
             ' Only the purchase, receive-from-PO and receipt types fill rows in the vendor report.
             ' Any other report type leaves the built header with no rows, and the method returns
             ' True.
@@ -1283,56 +1269,56 @@ Public Class Cls_Report_Transfer_Receipt
                 Select Case Report_Type
                     Case Report_Document.Perchase
                         Dim StrDocType As String = Perchase_Document
-                        ' The summed and detailed vendor queries both write into DtSum; the
+                        ' The summed and detailed vendor queries both write into Dt; the
                         ' summing argument passed here decides which shape of rows comes back.
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Purchase, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Purchase, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_SumByVender(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_SumByVender(Conn, Dt, ReturnDataSet)
                         End If
                     Case Report_Document.ReceivFromPO
                         Dim StrDocType As String = Receive_PO
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receive, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receive, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_SumByVender(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_SumByVender(Conn, Dt, ReturnDataSet)
                         End If
                     Case Report_Document.Receipt
                         Dim StrDocType As String = Receipt_Document
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receipt, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receipt, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, True, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_SumByVender(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_SumByVender(Conn, Dt, ReturnDataSet)
                         End If
                 End Select
             Else
                 Select Case Report_Type
                     Case Report_Document.Perchase
                         Dim StrDocType As String = Perchase_Document
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Purchase, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Purchase, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_Data(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_Data(Conn, Dt, ReturnDataSet)
                         End If
                     Case Report_Document.ReceivFromPO
                         Dim StrDocType As String = Receive_PO
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receive, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receive, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_Data(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_Data(Conn, Dt, ReturnDataSet)
                         End If
                     Case Report_Document.Receipt
                         Dim StrDocType As String = Receipt_Document
-                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receipt, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, DtSum) = False Then
+                        If DisplayInventoryReport(Dbutil, Conn, pRoMiSeInventoryReportModule.ReportType.Receipt, pRoMiSeInventoryReportModule.ReportGroupBy.ByVendor, StrDocType, ViewReportStatus, False, True, GroupMatID, DeptMatID, MatID, GroupVendorId, VendorShopID, VendorID, ProLevelID, 0, StartDate, EndDate, 1, StrErr, Dt) = False Then
                             Return False
                         End If
-                        If DtSum.Rows.Count > 0 Then
-                            Call AddDataInDataSet_ForShow_Data(Conn, DtSum, ReturnDataSet)
+                        If Dt.Rows.Count > 0 Then
+                            Call AddDataInDataSet_ForShow_Data(Conn, Dt, ReturnDataSet)
                         End If
                 End Select
             End If
