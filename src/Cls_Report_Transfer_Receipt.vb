@@ -10,10 +10,10 @@ Public Class Cls_Report_Transfer_Receipt
     Const Perchase_Document As String = "1"
     Private ClsSql As New ClsSql
     Private ClsFunc As New ClsFunction
-    Private StatusId As String = Receive_PO
+    Private StatusId As String = "2"
     Private Dbutil As New POSMySQL.POSControl.CDBUtil
     ''' <summary>
-    ''' Write-only. The default value "2" is the same code as Receive_PO.
+    ''' Write-only. The default "2" is the status that takes every document, as in ClsSql.
     ''' </summary>
     Public WriteOnly Property Status() As String
         Set(ByVal value As String)
