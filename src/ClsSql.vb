@@ -4,7 +4,6 @@ Imports CostingClass.pRoMiSeCosting
 
 Public Class ClsSql
     Dim Dbutil As New CDBUtil
-    Dim Dbutils As New CDBUtil
     Dim ClsFunc As New ClsFunction
     Dim ClsCost As New CostClass
 
